@@ -13,7 +13,9 @@ Public Class Form1
         ' restarts the application.
         If (NewGotoURL.DialogResult <> Windows.Forms.DialogResult.OK) Or (Address = "") Then
             Application.Restart()
+            End
         End If
+        Main.Show()
 
 
         Button1_Click(Nothing, Nothing)
