@@ -33,7 +33,7 @@ Partial Class URL
         Me.Label1.AutoSize = True
         Me.Label1.Location = New System.Drawing.Point(12, 15)
         Me.Label1.Name = "Label1"
-        Me.Label1.Text = "Server address:"
+        Me.Label1.Text = "Address of the upload server:"
         '
         'TextBox1
         '
@@ -76,7 +76,7 @@ Partial Class URL
         Me.MinimizeBox = False
         Me.Name = "URL"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
-        Me.Text = "AldaTor"
+        Me.Text = "Server address"
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
