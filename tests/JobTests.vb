@@ -5,6 +5,7 @@ Imports AldaTor.My
 ''' One test a job, through the program's own forms and modules as the program joins them, on the
 ''' Win32 stand-in, the upload server stand-in and the X display of the test run.
 ''' </summary>
+<Collection("Program")>
 Public Class JobTests
 
     Private Shared Function Answer(ByVal Owner As Form1, ByVal Typed As String, ByVal Ok As Boolean) As DialogResult
@@ -114,6 +115,7 @@ Public Class JobTests
     End Sub
 End Class
 
+<Collection("Program")>
 Public Class ExitTests
     ''' <summary>Answers the message box that the Exit item asks, once it is up.</summary>
     Private Shared Sub AnswerLater(ByVal Keys As String)
@@ -144,12 +146,15 @@ Public Class ExitTests
     End Sub
 End Class
 
+<Collection("Program")>
 Public Class StartTests
     Private Shared Sub Focus(ByVal Title As String)
         For i As Integer = 1 To 100
             Dim Found As String = Xdotool("search --onlyvisible --name ""^" & Title & "$""")
             If Found <> "" Then
                 Xdotool("windowactivate --sync " & Found.Split(CChar(vbLf))(0))
+                ' A dialog that has just come up may not take keys yet.
+                Threading.Thread.Sleep(1000)
                 Exit Sub
             End If
             Threading.Thread.Sleep(200)
@@ -164,8 +169,11 @@ Public Class StartTests
         Dim First As Process = Process.Start(New ProcessStartInfo("mono", """" & Program & """") With {.WorkingDirectory = Work, .UseShellExecute = False})
         Try
             Focus("Server address")
-            Xdotool("key Escape")
-            Assert.True(First.WaitForExit(20000))
+            For i As Integer = 1 To 5
+                Xdotool("key Escape")
+                If First.WaitForExit(5000) Then Exit For
+            Next
+            Assert.True(First.HasExited)
             Focus("Server address")
             Xdotool("type " & ServerAddress)
             Xdotool("key Return")

@@ -1,6 +1,7 @@
 Imports System.Text.RegularExpressions
 
 ''' <summary>The rules that the jobs rest on, in IOjpg, general and HotkeyEventArgs.</summary>
+<Collection("Program")>
 Public Class RuleTests
 
     <Fact>

@@ -2,36 +2,26 @@ Imports System.Collections.Concurrent
 Imports System.Runtime.ExceptionServices
 Imports System.Threading
 
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 ''' <summary>
-''' What the tests share: one thread that runs the program's forms, as the program's own UI thread
-''' does; a working directory for the captures; and the upload server stand-in on a free port.
+''' All tests are in one collection, so they run one at a time, and share the upload server
+''' stand-in, which stops after the last of them.
 ''' </summary>
-Friend Module TestHost
-    Public ReadOnly Folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "aldator-" & Guid.NewGuid().ToString("N"))).FullName
-    Public ReadOnly Uploads As String = Path.Combine(Folder, "uploads")
-    Public ServerAddress As String
-    Private Server As Process
-    Private ReadOnly Work As New BlockingCollection(Of Action)
+<CollectionDefinition("Program")>
+Public Class ProgramCollection
+    Implements ICollectionFixture(Of ServerStandIn)
+End Class
 
-    Sub New()
-        Environment.CurrentDirectory = Folder
+Public Class ServerStandIn
+    Implements IDisposable
+    Private ReadOnly Server As Process
+
+    Public Sub New()
         Dim Free As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         Free.Start()
         Dim Port As Integer = CType(Free.LocalEndpoint, Net.IPEndPoint).Port
         Free.Stop()
         ServerAddress = "http://127.0.0.1:" & Port
         Server = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "server.exe") & """ " & Port & " """ & Uploads & """") With {.UseShellExecute = False})
-        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() Server.Kill()
-        Dim UI As New Thread(Sub()
-                                 For Each Job As Action In Work.GetConsumingEnumerable()
-                                     Job()
-                                 Next
-                             End Sub) With {.IsBackground = True}
-        UI.SetApartmentState(ApartmentState.STA)
-        UI.Start()
-        load_default_if_needed()
         For i As Integer = 1 To 50
             Try
                 Call New Net.WebClient().DownloadString(ServerAddress & "/application.php")
@@ -40,6 +30,39 @@ Friend Module TestHost
                 Thread.Sleep(200)
             End Try
         Next
+    End Sub
+
+    ''' <summary>
+    ''' Stops the server, and takes Main's tray icon away on the UI thread: Mono's NotifyIcon does not
+    ''' join the container it is given, so it outlives Main, and its finalizer would wait for the UI
+    ''' thread for ever.
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Server.Kill()
+        OnUI(Sub() AldaTor.My.MyProject.Forms.Main.NotifyIcon1.Dispose())
+    End Sub
+End Class
+
+''' <summary>
+''' What the tests share: one thread that runs the program's forms, as the program's own UI thread
+''' does, and a working directory for the captures.
+''' </summary>
+Friend Module TestHost
+    Public ReadOnly Folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "aldator-" & Guid.NewGuid().ToString("N"))).FullName
+    Public ReadOnly Uploads As String = Path.Combine(Folder, "uploads")
+    Public ServerAddress As String
+    Private ReadOnly Work As New BlockingCollection(Of Action)
+
+    Sub New()
+        Environment.CurrentDirectory = Folder
+        load_default_if_needed()
+        Dim UI As New Thread(Sub()
+                                 For Each Job As Action In Work.GetConsumingEnumerable()
+                                     Job()
+                                 Next
+                             End Sub) With {.IsBackground = True}
+        UI.SetApartmentState(ApartmentState.STA)
+        UI.Start()
     End Sub
 
     ''' <summary>Runs a test's body on the UI thread and hands back what it threw.</summary>

@@ -33,7 +33,6 @@ static Display *dpy;
 static Display *display(void)
 {
     if (!dpy) {
-        XInitThreads();
         dpy = XOpenDisplay(NULL);
     }
     return dpy;
