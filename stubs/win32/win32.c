@@ -32,9 +32,8 @@ static Display *dpy;
 /* The stand-in's own display connection; the caller holds lock. */
 static Display *display(void)
 {
-    if (!dpy) {
+    if (!dpy)
         dpy = XOpenDisplay(NULL);
-    }
     return dpy;
 }
 
