@@ -25,6 +25,9 @@ Public Class Main
             If data.GetDataPresent(GetType(Bitmap)) Then
                 bmap = data.GetData(GetType(Bitmap))
                 bmap.Save(theFile, ImageFormat.Png)
+                bmap.Dispose()
+            Else
+                Return False
             End If
 
             ' Replacing the clipboard keeps the bitmap from being picked up again.
@@ -97,9 +100,9 @@ Public Class Main
             inVisibleHotkey.Close()
             Form1.Close()
             Try
-                ' Captures are saved by bare name, so every .png in the current directory is
-                ' removed.
-                Kill("*.png")
+                ' Captures are saved by bare name in the current directory; the pattern matches
+                ' their number-date-time names alone, so other .png files stay.
+                Kill("???-????????-??????.png")
             Catch
             End Try
             Me.Close()

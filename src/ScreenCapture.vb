@@ -82,11 +82,13 @@ Public Class ScreenCapture
                                    ByVal format As ImageFormat)
         Dim img As Image = CaptureWindow(handle)
         img.Save(filename, format)
+        img.Dispose()
         Form1.Button1_Click(Nothing, Nothing)
     End Sub
     Public Sub CaptureScreenToFile(ByVal filename As String, ByVal format As ImageFormat)
         Dim img As Image = CaptureScreen(0)
         img.Save(filename, format)
+        img.Dispose()
         Form1.Button1_Click(Nothing, Nothing)
     End Sub
 

@@ -45,9 +45,10 @@ Public Class inVisibleCapWin
 
     Private Sub inVisibleCapWin_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
 
-        Dim myPen As New Pen(Drawing.Color.Black, 2)
+        Using myPen As New Pen(Drawing.Color.Black, 2)
 
-        e.Graphics.DrawRectangle(myPen, drawRect)
+            e.Graphics.DrawRectangle(myPen, drawRect)
+        End Using
 
     End Sub
 

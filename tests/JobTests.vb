@@ -126,21 +126,22 @@ Public Class ExitTests
     End Sub
 
     <Fact>
-    Sub ExitAsksThenNoKeepsRunningAndYesDeletesTheCapturesAndClosesTheForms()
+    Sub ExitAsksThenNoKeepsRunningAndYesDeletesTheCapturesAloneAndClosesTheForms()
         OnUI(Sub()
                  Dim Tray As Main = MyProject.Forms.Main
                  Tray.Show()
                  MyProject.Forms.inVisibleHotkey.hotkey_unload()
                  lastFile = Path.Combine(Folder, "last.png")
                  File.WriteAllText(lastFile, "capture")
-                 File.WriteAllText(Path.Combine(Folder, "older.png"), "capture")
+                 File.WriteAllText(Path.Combine(Folder, "515-12152026-184656.png"), "capture")
+                 File.WriteAllText(Path.Combine(Folder, "holiday.png"), "not a capture")
                  AnswerLater("Tab Return")
                  Tray.ToolStripMenuItem1.PerformClick()
                  Assert.True(File.Exists(lastFile))
                  Assert.False(Tray.IsDisposed)
                  AnswerLater("Return")
                  Tray.ToolStripMenuItem1.PerformClick()
-                 Assert.Empty(Directory.GetFiles(Folder, "*.png"))
+                 Assert.Equal({Path.Combine(Folder, "holiday.png")}, Directory.GetFiles(Folder, "*.png"))
                  Assert.True(Tray.IsDisposed)
              End Sub)
     End Sub
