@@ -52,7 +52,7 @@ Public Class ScreenCapture
     Public Function CaptureWindow(ByVal handle As IntPtr) As Drawing.Image
         Dim hdcSrc As IntPtr = User32.GetWindowDC(handle)
 
-        Dim b As IntPtr
+        Dim hBitmap As IntPtr
         Dim w, h As Int32
 
         Dim wRect As New User32.RECT()
@@ -64,18 +64,18 @@ Public Class ScreenCapture
         h = wRect.bottom - wRect.top
 
         Dim hdcDest As IntPtr = GDI32.CreateCompatibleDC(hdcSrc)
-        b = GDI32.CreateCompatibleBitmap(hdcSrc, w, h)
+        hBitmap = GDI32.CreateCompatibleBitmap(hdcSrc, w, h)
 
-        Dim o As IntPtr = GDI32.SelectObject(hdcDest, b)
+        Dim hOld As IntPtr = GDI32.SelectObject(hdcDest, hBitmap)
 
         ' The window DC's origin is the window's top-left corner, so the source starts at 0, 0.
         GDI32.BitBlt(hdcDest, 0, 0, w, h, hdcSrc, 0, 0, GDI32.SRCCOPY)
 
-        GDI32.SelectObject(hdcDest, o)
+        GDI32.SelectObject(hdcDest, hOld)
         GDI32.DeleteDC(hdcDest)
         User32.ReleaseDC(handle, hdcSrc)
-        Dim img As Image = Image.FromHbitmap(b)
-        GDI32.DeleteObject(b)
+        Dim img As Image = Image.FromHbitmap(hBitmap)
+        GDI32.DeleteObject(hBitmap)
         Return img
     End Function
     Public Sub CaptureWindowToFile(ByVal handle As IntPtr, ByVal filename As String, _
