@@ -7,8 +7,8 @@ Module IOjpg
         Prefix_fn = "pic"
         Subfix_fn = "jpg"
         ' Misc
-        hotfsModifiers = 2
-        hotVkey = 71
+        hotfsModifiers = HotkeyApi.HotkeyModifiers.Control
+        hotVkey = Keys.G
         Area = 2
 
     End Sub
