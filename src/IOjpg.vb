@@ -15,9 +15,7 @@ Module IOjpg
 
     ' Get startup path
     Public Sub get_Startup_path()
-        Dim pa As String = System.Windows.Forms.Application.StartupPath()
-        pa = Standardize_path(pa)
-        Startup_path = pa
+        Startup_path = Standardize_path(System.Windows.Forms.Application.StartupPath())
     End Sub
 
     ' Breaks a line to variables and values

@@ -7,18 +7,16 @@ Public Class inVisibleCapWin
     Dim drawRect As Rectangle
     Private Sub inVisibleCapWin_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
         start = True
-        Dim mousePos As New Point()
         ' Uses screen coordinates rather than e.Location, so the drag rectangle is in screen
         ' space.
-        mousePos = Cursor.Position
+        Dim mousePos As Point = Cursor.Position
         startX = mousePos.X
         startY = mousePos.Y
     End Sub
 
     Private Sub inVisibleCapWin_MouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         If start Then
-            Dim mousePos As New Point()
-            mousePos = Cursor.Position
+            Dim mousePos As Point = Cursor.Position
             drawRect = makeRectangle(startX, startY, mousePos.X, mousePos.Y)
             ' The whole-form invalidation clears the previous outline before the new one is
             ' painted.
